@@ -84,6 +84,11 @@ Module Gear_Module
 
         tmp2 = CalcGear(Param, TempFile)
         If tmp2 Is Nothing Then
+            ' The writers are closed here too, so that the next run can open the same files.
+            TempFile.swFile_SP.Close()
+            TempFile.swFile_Line.Close()
+            TempFile.swFile_ARC.Close()
+            TempFile.swFile_Log.Close()
             MessageBox.Show("インボリュート図形が交差します。パラメータを見直して下さい!", "平歯車作成", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
             i = -2
             Ret(0) = i
@@ -109,7 +114,7 @@ Module Gear_Module
                     arcendpoint2, arcendpoint3, arcendpoint4)
 
         ' All four writers are closed first so their buffered text is on disk before mergeFIle
-        ' reads the files back. TempFile holds them, and nothing else closes them.
+        ' reads the files back. TempFile holds them, and only this and the crossing path above close them.
         TempFile.swFile_SP.Close()
         TempFile.swFile_Line.Close()
         TempFile.swFile_ARC.Close()
