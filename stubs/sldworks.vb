@@ -64,9 +64,9 @@ Namespace SolidWorks.Interop.sldworks
         Friend AddToDB As Boolean
 
         Public Sub New()
-            SketchManager = New SketchManager(Me)
-            Extension = New ModelDocExtension(Me)
-            FeatureManager = New FeatureManager(Me)
+            SketchManager = New SketchManager With {.Doc = Me}
+            Extension = New ModelDocExtension With {.Doc = Me}
+            FeatureManager = New FeatureManager With {.Doc = Me}
             For Each planeName As String In {"Front Plane", "Top Plane", "Right Plane"}
                 Features.Add(New Feature(Me, planeName, SelType.Plane))
             Next
@@ -134,11 +134,7 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Public Class ModelDocExtension
-        Private ReadOnly Doc As ModelDoc2
-
-        Friend Sub New(ByVal Doc As ModelDoc2)
-            Me.Doc = Doc
-        End Sub
+        Friend Doc As ModelDoc2
 
         ''' <summary>
         ''' Selects a plane ("PLANE") or the origin "Point1@Origin" ("EXTSKETCHPOINT") by name;
@@ -194,11 +190,7 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Public Class FeatureManager
-        Private ReadOnly Doc As ModelDoc2
-
-        Friend Sub New(ByVal Doc As ModelDoc2)
-            Me.Doc = Doc
-        End Sub
+        Friend Doc As ModelDoc2
 
         ''' <summary>
         ''' Extrudes the active sketch by D1, reversed when Dir is True, and closes the sketch. With
@@ -249,11 +241,7 @@ Namespace SolidWorks.Interop.sldworks
     ''' sketch the segment is made but kept in no sketch.
     ''' </summary>
     Public Class SketchManager
-        Private ReadOnly Doc As ModelDoc2
-
-        Friend Sub New(ByVal Doc As ModelDoc2)
-            Me.Doc = Doc
-        End Sub
+        Friend Doc As ModelDoc2
 
         Public ReadOnly Property ActiveSketch As Sketch
             Get
@@ -286,7 +274,7 @@ Namespace SolidWorks.Interop.sldworks
                 xy.Add(PointData(i))
                 xy.Add(PointData(i + 1))
             Next
-            Return Add(New SketchSegment, 3, xy.ToArray)
+            Return Add(New SketchSpline, 3, xy.ToArray)
         End Function
 
         Private Function Add(ByVal Seg As SketchSegment, ByVal SegType As Integer, ByVal xy() As Double) As SketchSegment
@@ -349,6 +337,10 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Public Class SketchLine
+        Inherits SketchSegment
+    End Class
+
+    Public Class SketchSpline
         Inherits SketchSegment
     End Class
 

@@ -82,10 +82,8 @@ Public Class DialogTests
 
     <Fact>
     Sub Run_DrawsTheGearInTheActivePartAndCloses()
-        Dim app As New SldWorks
-        Dim part As ModelDoc2 = app.NewPart()
-        part.Extension.SelectByID2("Front Plane", "PLANE", 0, 0, 0, False, 0, Nothing, 0)
-        Dim driver As ModalDriver = OpenDialog(app, Sub(f)
+        Dim part As ModelDoc2 = NewPart()
+        Dim driver As ModalDriver = OpenDialog(App, Sub(f)
                                                         f.ComboBox_m.Text = "2"
                                                         f.CheckBox_extrude.Checked = True
                                                         f.Button1.PerformClick()
