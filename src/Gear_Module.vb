@@ -114,7 +114,8 @@ Module Gear_Module
                     arcendpoint2, arcendpoint3, arcendpoint4)
 
         ' All four writers are closed first so their buffered text is on disk before mergeFIle
-        ' reads the files back. TempFile holds them, and only this and the crossing path above close them.
+        ' reads the files back. TempFile holds them, and only this and the crossing path above
+        ' close them.
         TempFile.swFile_SP.Close()
         TempFile.swFile_Line.Close()
         TempFile.swFile_ARC.Close()
