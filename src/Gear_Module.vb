@@ -122,15 +122,16 @@ Module Gear_Module
         TempFile.swFile_Log.Close()
         mergeFIle(TempFile)
         tmp1 = DrawMain(iSwApp, swModel, FormMe, Param, TempFile, startang_rad, startang_deg, endang_rad, endang_deg, pointArray1, pointArray2, linearray1, linearray2, arcendpoint1, arcendpoint2, arcendpoint3, arcendpoint4, SetRelationsFlag1, SetRelationsFlag2)
-        ' Extruding consumes the sketch. Otherwise the sketch is reopened for editing.
-        If Param.extrudeFlag = 1 Then
+        ' Extruding consumes the sketch. Otherwise the sketch is reopened for editing. Neither
+        ' happens when drawing returned a negative code, since then no gear was drawn.
+        If Param.extrudeFlag = 1 And tmp1(0) = 0 Then
             ExtrudeSketch(swModel, Param.extrudeVal)
-        Else
+        ElseIf tmp1(0) = 0 Then
             swModel.EditSketch()
         End If
-        ' Only -1 from drawing maps to -3. Other negative codes, such as -2 for a non-empty
-        ' sketch, leave Ret(0) at 0 and are found in Ret(1)(0).
-        If tmp1(0) = -1 Then
+        ' Any negative code from drawing (-1 with no active sketch, -2 for a non-empty sketch)
+        ' maps to -3; the drawing code itself is in Ret(1)(0).
+        If tmp1(0) < 0 Then
             i = -3
         End If
         Ret(0) = i
@@ -437,12 +438,11 @@ Module Gear_Module
         '基準ピッチ円半径
         radius1 = Param.d / 2
         LogWrite1(radius1, Param.rg, TempFile.swFile_Log, "基準ピッチ円半径")
-        ' With calType 1 the root radius is passed in the base-radius slot, so pfai is taken
-        ' relative to the root circle.
+        ' Both types take pfai from the base circle, whose involute the flank points follow.
         If Param.calType = 0 Then
             thetaarray = GetTheta_fai(radius1, Param.rg)
         Else
-            thetaarray = GetTheta_fai(radius1, Param.df * 0.5)
+            thetaarray = GetTheta_fai(radius1, Param.rg)
         End If
         pfai = thetaarray(2)
         sohen1 = thetaarray(3)
@@ -462,11 +462,11 @@ Module Gear_Module
         If Param.calType = 0 Then
             startgearposition = RotatePoint(Param.rg, 0, startgearpara * -1)
         Else
-            startgearposition = RotatePoint(Param.df * 0.5, 0, startgearpara * -1)
+            startgearposition = RotatePoint(Param.df * 0.5, 0, GetTheta_fai(Param.df * 0.5, Param.rg)(2) - startgearpara)
         End If
 
-        ' The first point lies on the start circle, either base or root, on the ray of the
-        ' involute origin, and is rotated with the rest of the flank.
+        ' The first point lies on the start circle, either base or root, on the base-circle
+        ' involute at that radius, and is rotated with the rest of the flank.
         points1(0) = SetPoint3DClass(startgearposition.x, startgearposition.y, 0)
         logstr = points1(0).x.ToString + "," + points1(0).y.ToString
         TempFile.swFile_SP.WriteLine(logstr)
@@ -1687,7 +1687,8 @@ Module Gear_Module
         Dim sg As SolidWorks.Interop.sldworks.SketchSegment
         sg1 = swModel.SketchManager
         sg = sg1.CreateCircle(startp1.x * Tol1, startp1.y * Tol1, 0, (r * 0.5) * Tol1, 0, 0)
-        sg.ConstructionGeometry = True
+        ' With no active sketch nothing is drawn; DrawGeo's check then returns -1.
+        If sg IsNot Nothing Then sg.ConstructionGeometry = True
         Return 0
     End Function
 

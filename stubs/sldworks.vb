@@ -238,7 +238,7 @@ Namespace SolidWorks.Interop.sldworks
 
     ''' <summary>
     ''' Each Create method adds its segment to the active sketch and returns it. With no active
-    ''' sketch the segment is made but kept in no sketch.
+    ''' sketch it draws nothing and returns Nothing.
     ''' </summary>
     Public Class SketchManager
         Friend Doc As ModelDoc2
@@ -284,7 +284,8 @@ Namespace SolidWorks.Interop.sldworks
                 Seg.Points.Add(New SketchPoint With {.X = xy(i), .Y = xy(i + 1)})
             Next
             Seg.Sketch = Doc.ActiveSketch
-            If Seg.Sketch IsNot Nothing Then Seg.Sketch.Segments.Add(Seg)
+            If Seg.Sketch Is Nothing Then Return Nothing
+            Seg.Sketch.Segments.Add(Seg)
             Return Seg
         End Function
     End Class

@@ -104,6 +104,13 @@ Public Class GearModuleTests
         Assert.Equal(84, Segments(sk).Where(Function(s) s.GetType = 3).Count)
         Assert.Equal(42, ArcsOfRadius(sk, 44))
         Assert.Equal(42, ArcsOfRadius(sk, 39.5))
+        ' Every point of tooth 0's first flank, from the root circle on, lies on the base-circle
+        ' involute of a tooth centred on +x: inv(α_r) - inv(20°) - π/2z from the axis.
+        Dim inv = Function(alpha As Double) Math.Tan(alpha) - alpha
+        Dim rg As Double = 0.042 * Math.Cos(Math.PI / 9)
+        For Each p As SketchPoint In Segments(sk).First(Function(s) s.GetType = 3).Points
+            Assert.Equal(inv(Math.Acos(rg / Radius(p))) - inv(Math.PI / 9) - Math.PI / 84, Math.Atan2(p.Y, p.X), 6)
+        Next
     End Sub
 
     <Fact>
@@ -126,13 +133,15 @@ Public Class GearModuleTests
         Assert.Equal(121, Segments(SketchOf(part)).Count)
         Assert.Equal(4, part.Features.Count)
 
+        ' The run that stops on the drawn sketch reports a failure and extrudes nothing.
         Using driver As New ModalDriver
-            Dim ret As Object = MakeGearOn(part, "2", "20", "20")
-            Assert.Equal(0, ret(0))
+            Dim ret As Object = MakeGearOn(part, "2", "20", "20", "10", True)
+            Assert.Equal(-3, ret(0))
             Assert.Equal(-2, ret(1)(0))
             Assert.Equal({"スケッチ内に既存要素があるため作図は中止します！"}, driver.Messages)
         End Using
         Assert.Equal(121, Segments(SketchOf(part)).Count)
+        Assert.Equal(4, part.Features.Count)
     End Sub
 
     <Fact>
