@@ -155,8 +155,9 @@ Public Class Form3
             End If
 
         Catch ex As Exception
-            ' Any exception while reading the document or building the gear closes the dialog
-            ' without a message.
+            ' Any exception while reading the document or building the gear is shown, and then
+            ' the dialog closes.
+            MessageBox.Show(ex.Message, "平歯車作成", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Me.Close()
 
         End Try
