@@ -48,10 +48,8 @@ Module Gear_Module
         Dim startang_rad, endang_rad, startang_deg, endang_deg As Double
         Dim pointArray1(), pointArray2() As Gear_Point3DClass
         Dim linearray1(1), linearray2(1) As Gear_Point3DClass
-        Dim i, j As Integer
+        Dim i As Integer
         Dim arcendpoint1(1), arcendpoint2(1), arcendpoint3(1), arcendpoint4(1) As Double
-        Dim mp As New Gear_Point3DClass
-        Dim np1, np2 As New Gear_Point3DClass
         Dim TempFile As Gear_TempFileClass
         Dim tmp1 As Object
         Dim tmp2 As Object
@@ -149,7 +147,6 @@ Module Gear_Module
                          ByVal TextBox_a As System.Windows.Forms.TextBox, _
                          ByVal TextBox_extrude As System.Windows.Forms.TextBox, _
                          ByVal CheckBox_extrude As System.Windows.Forms.CheckBox) As Object
-        Dim i, j As Integer
         Dim m As Double
         Dim z As Integer
         Dim a, a_rad As Double
@@ -163,25 +160,14 @@ Module Gear_Module
         Dim pitchang_rad As Double
         Dim pitchang_deg As Double
         Dim pitch_r As Double
-        Dim theta1 As Double
-        Dim angle1 As Double
-        Dim mp(1), np(1) As Gear_Point3DClass
         Dim er As Integer
-        Dim logstr, LogFilePath As String
+        Dim LogFilePath As String
         Dim nowDateTime As DateTime
         Dim DateTimeStr As String
         Dim tmpPSPath, tmpPLPath, tmpPAPath, tmpPPath As String
-        Dim theta, fai, ang_sp, ang_ep, ang_s, ang_e As Double
         Dim bConfirm As Boolean
 
-        Dim thetaarray(3) As Double
-        Dim swpartdoc As IPartDoc
-        Dim pointsplit As Integer
         Dim sang_rad, sang_deg As Double ' 歯厚の角度
-        Dim n As String
-
-        Dim cpoint, spoint, epoint As New Gear_Point3DClass
-        Dim arcpoint1(1), arcpoint2(1), arcpoint3(1), arcpoint4(1) As Double
 
         Dim tmp3(1) As Object
         Dim Param As New Gear_ParamClass
@@ -402,21 +388,18 @@ Module Gear_Module
     ''' read by index, or Nothing when the flanks cross.
     ''' </summary>
     Function CalcGear(ByVal Param As Gear_ParamClass, ByVal TempFile As Gear_TempFileClass) As Object
-        Dim deltalengh As Double
-        Dim rang As Double
         Dim ArcEndpoint1(1), ArcEndpoint2(1), ArcEndpoint3(1), ArcEndpoint4(1) As Double
         Dim linearray1(1), linearray2(1) As Gear_Point3DClass
         Dim calcpoint1, calcpoint2 As New Gear_Point3DClass
         Dim tmpArcAng As New Gear_ArcAngClass
         Dim points1(), points2() As Gear_Point3DClass
         Dim startang_rad, endang_rad, startang_deg, endang_deg As Double
-        Dim i, j As Integer
-        Dim radius1, angle1, radius2, angle2 As Double
-        Dim rad1, ang1, rad2, ang2 As Double
-        Dim cdx1, cdy1, cdx2, cdy2 As Double
+        Dim i As Integer
+        Dim radius1, radius2, angle2 As Double
+        Dim rad2 As Double
+        Dim cdx2, cdy2 As Double
         Dim thetaarray(3) As Double
         Dim sohen1, sohen2 As Double
-        Dim sweepang As Double
         Dim pfai As Double
         Dim theta, fai As Double
 
@@ -646,7 +629,6 @@ Module Gear_Module
         Dim i, j As Integer
         Dim np1, startPoint2, endPoint1, startPoint As New Gear_Point3DClass
         Dim radpitchang As Double
-        Dim distancepoint As Double
         Dim ll1, ll2 As Gear_Point3DClass
         Dim aap1, aap2 As Gear_Point3DClass
         Dim logstr As String
@@ -769,13 +751,9 @@ Module Gear_Module
                       ByVal SetRelationsFlag1 As Integer, _
                       ByVal SetRelationsFlag2 As Integer) As Object
 
-        Dim linelength, radiuspitchcircle, radiuspitchcircle2, radiustipcircle, radiusstartcircle As Double
-        Dim radiuspitchcircle3, radiuspitchcircle4 As Double
-        Dim rootaligner1, rootaligner2 As Double
         Dim swFeature As SolidWorks.Interop.sldworks.Feature
         Dim swsketchname As String
         Dim er, sg2id1, sg2id2, sg1id1, sg1id2 As Integer
-        Dim tipcirdis As Double
         Dim Ret(1) As Object
         Dim arrays() As Integer
         Dim gearcenterpoint As New Gear_Point3DClass
@@ -1094,7 +1072,6 @@ Module Gear_Module
     Sub ExtrudeSketch(ByVal swModel As SolidWorks.Interop.sldworks.ModelDoc2, extrudeVal As Double)
         Dim swFeatMgr As SolidWorks.Interop.sldworks.FeatureManager
         Dim swFeat As SolidWorks.Interop.sldworks.Feature
-        Dim depth As Double
 
         swFeatMgr = swModel.FeatureManager
 
@@ -1142,7 +1119,6 @@ Module Gear_Module
         Dim rec As String
         Dim fields As String()
         Dim FileArray() As String
-        Dim i As Integer
         Dim RecCount As Integer
         Dim Entity As String
 
@@ -1400,7 +1376,7 @@ Module Gear_Module
     ''' </summary>
     Sub LogWrite1(ByVal r As Double, ByVal rg As Double, ByVal swFile2 As StreamWriter, ByVal s0 As String)
         Dim w1(3) As Double
-        Dim cp, cp2, cdx2, cdy2, deldistancepoint, ang_s, ang_r As Double
+        Dim cp, cp2, cdx2, cdy2, deldistancepoint, ang_r As Double
         Dim pfai As Double
         Dim sohen1 As Double
         Dim theta As Double
@@ -1510,9 +1486,7 @@ Module Gear_Module
                             ByVal swModel As SolidWorks.Interop.sldworks.ModelDoc2, _
                             ByVal StartPoint As Gear_Point3DClass) As Integer
 
-        Dim poinintarray(2), arrangearray(2) As Double
         Dim skptend() As Object
-        Dim gpoint As New Gear_Point3DClass
         Dim Retcode As Integer
         Dim er As Integer
 
@@ -1546,12 +1520,10 @@ Module Gear_Module
         Dim dxf() As Gear_GeoSetClass
         Dim EntityType, i, J, lop As Integer
         Dim pointarray() As Gear_Point3DClass
-        Dim startp1 As New Gear_Point3DClass
         Dim centerpoint As New Gear_Point3DClass
         Dim s0, s1 As Gear_Point3DClass
         Dim flag As Boolean
         Dim er As Integer
-        Dim skptend(1) As SolidWorks.Interop.sldworks.SketchPoint
         Dim pointIndex As Integer = -1
 
         Dim swsketch As SolidWorks.Interop.sldworks.Sketch
@@ -1718,7 +1690,7 @@ Module Gear_Module
         Dim endangle As Double
         Dim pl As String
         Dim pointArray() As Gear_GeoSetClass = Nothing
-        Dim s0, s1, startp2 As New Gear_Point3DClass
+        Dim s0, s1 As New Gear_Point3DClass
         Dim j As Integer
         Dim pos32 As String
         Dim lop As Integer
@@ -1830,9 +1802,8 @@ Module Gear_Module
 
     Function GetArcPoint2(ByVal cp As Gear_Point3DClass, ByVal ArcRad As Double, ByVal startAng As Double, ByVal endAng As Double, ByVal mFlag As Boolean) As Double()
         Dim ArcAng(5) As Double
-        Dim startHenkan, endHenkan, nakaAngleHenekan, mm2mDiv As Double
+        Dim startHenkan, endHenkan, mm2mDiv As Double
         Dim nakaAng As Double
-        Dim tmpPoint1, tmpPoint2 As New Gear_Point3DClass
         startHenkan = deg2rad(startAng)
         endHenkan = deg2rad(endAng)
         nakaAng = (endHenkan + startHenkan) / 2

@@ -46,14 +46,10 @@ Namespace SolidWorks.Interop.sldworks
         End Function
     End Class
 
-    Public Interface IPartDoc
-    End Interface
-
     ''' <summary>
     ''' The part: its feature tree (the three planes first), the selection and the open sketch.
     ''' </summary>
     Public Class ModelDoc2
-        Implements IPartDoc
         Public ReadOnly Features As New List(Of Feature)
         Public ReadOnly SelectionManager As New SelectionMgr
         Public ReadOnly SketchManager As SketchManager
