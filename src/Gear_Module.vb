@@ -95,10 +95,10 @@ Module Gear_Module
         Else
             pointArray1 = tmp2(0)
             pointArray2 = tmp2(1)
-            startang_rad = CDbl(tmp2(2))
-            startang_deg = CDbl(tmp2(3))
-            endang_rad = CDbl(tmp2(4))
-            endang_deg = CDbl(tmp2(5))
+            startang_rad = tmp2(2)
+            startang_deg = tmp2(3)
+            endang_rad = tmp2(4)
+            endang_deg = tmp2(5)
             linearray1 = tmp2(6)
             linearray2 = tmp2(7)
             arcendpoint1 = tmp2(8)
@@ -340,7 +340,6 @@ Module Gear_Module
         swFile2.WriteLine("歯厚," + s.ToString)
         swFile2.WriteLine("歯厚角度," + sang_deg.ToString)
 
-        ReDim tmp3(26)
         Param.m = m
         Param.z = z
         Param.a_deg = a
@@ -399,7 +398,7 @@ Module Gear_Module
         Dim rad2 As Double
         Dim cdx2, cdy2 As Double
         Dim thetaarray(3) As Double
-        Dim sohen1, sohen2 As Double
+        Dim sohen2 As Double
         Dim pfai As Double
         Dim theta, fai As Double
 
@@ -422,13 +421,8 @@ Module Gear_Module
         radius1 = Param.d / 2
         LogWrite1(radius1, Param.rg, TempFile.swFile_Log, "基準ピッチ円半径")
         ' Both types take pfai from the base circle, whose involute the flank points follow.
-        If Param.calType = 0 Then
-            thetaarray = GetTheta_fai(radius1, Param.rg)
-        Else
-            thetaarray = GetTheta_fai(radius1, Param.rg)
-        End If
+        thetaarray = GetTheta_fai(radius1, Param.rg)
         pfai = thetaarray(2)
-        sohen1 = thetaarray(3)
 
         ' This rotation centres the tooth on the +x axis. The involute meets the pitch circle at
         ' polar angle inv(α), so turning by -(inv(α) + half the tooth angle) puts that point at
@@ -492,8 +486,6 @@ Module Gear_Module
             startgearposition = RotatePoint(cdx2, cdy2, startgearpara * -1)
             cdx2 = startgearposition.x
             cdy2 = startgearposition.y
-            points1(i) = SetPoint3DClass(cdx2, cdy2, 0)
-
             points1(i) = SetPoint3DClass(cdx2, cdy2, 0)
             logstr = cdx2.ToString + "," + cdy2.ToString
             TempFile.swFile_SP.WriteLine(logstr)
@@ -627,7 +619,7 @@ Module Gear_Module
                     arcendpoint3() As Double, _
                     arcendpoint4() As Double)
         Dim i, j As Integer
-        Dim np1, startPoint2, endPoint1, startPoint As New Gear_Point3DClass
+        Dim np1, startPoint As New Gear_Point3DClass
         Dim radpitchang As Double
         Dim ll1, ll2 As Gear_Point3DClass
         Dim aap1, aap2 As Gear_Point3DClass
@@ -681,12 +673,6 @@ Module Gear_Module
         For i = 2 To Param.z
             radpitchang = Param.pitchang_rad * (i - 1)
             '基準ピッチ線からの角度、回転角
-            startPoint2.x = arcendpoint1(0)
-            startPoint2.y = arcendpoint1(1)
-            endPoint1.x = arcendpoint2(0)
-            endPoint1.y = arcendpoint2(1)
-
-
             aap1 = RotatePoint(arcendpoint1(0), arcendpoint1(1), radpitchang)
             aap2 = RotatePoint(arcendpoint2(0), arcendpoint2(1), radpitchang)
             ' Angles are recomputed from the rotated ends instead of adding the pitch angle, so
@@ -707,9 +693,6 @@ Module Gear_Module
 
             ll1 = RotatePoint(arcendpoint3(0), arcendpoint3(1), radpitchang)
             ll2 = RotatePoint(arcendpoint4(0), arcendpoint4(1), radpitchang)
-            logstr = "ARC," + ll1.x.ToString + "," + ll1.y.ToString + _
-                     "," + ll2.x.ToString + "," + ll2.y.ToString
-
 
             tmpArcAng = SetArcAng(ll1, ll2, startPoint, 1)
             startang_rad = tmpArcAng.startAng
@@ -752,7 +735,6 @@ Module Gear_Module
                       ByVal SetRelationsFlag2 As Integer) As Object
 
         Dim swFeature As SolidWorks.Interop.sldworks.Feature
-        Dim swsketchname As String
         Dim er, sg2id1, sg2id2, sg1id1, sg1id2 As Integer
         Dim Ret(1) As Object
         Dim arrays() As Integer
@@ -780,7 +762,6 @@ Module Gear_Module
         'indexからsketchの名前を取得
         swFeature = swPartDoc.GetLastFeatureAdded
 
-        swsketchname = swFeature.Name
         swFeature.Select(False)
 
         swModel.EditSketch()
@@ -816,13 +797,9 @@ Module Gear_Module
     ''' </summary>
     Function Setsg4(ByVal swModel As SolidWorks.Interop.sldworks.ModelDoc2) As Integer
         Dim sksegment1 As Object
-        Dim arccnt, i, sksegemntcnt As Integer
+        Dim i, sksegemntcnt As Integer
         Dim swsketch As SolidWorks.Interop.sldworks.Sketch
         Dim skseg As SolidWorks.Interop.sldworks.SketchSegment
-
-        Dim swSelMgr As SolidWorks.Interop.sldworks.SelectionMgr
-
-        swSelMgr = swModel.SelectionManager
 
         swModel.ClearSelection2(True)
 
@@ -832,8 +809,6 @@ Module Gear_Module
             Setsg4 = 4
             Exit Function
         Else
-            arccnt = swsketch.GetArcCount
-
             sksegment1 = swsketch.GetSketchSegments
             sksegemntcnt = UBound(sksegment1)
 
@@ -861,18 +836,13 @@ Module Gear_Module
         Dim radius1 As Double
 
         Dim sksegment1 As Object
-        Dim arccnt, i, sksegemntcnt As Integer
+        Dim i, sksegemntcnt As Integer
         Dim swsketch As SolidWorks.Interop.sldworks.Sketch
-        Dim swSelMgr As SolidWorks.Interop.sldworks.SelectionMgr
 
         Dim skseg As SolidWorks.Interop.sldworks.SketchSegment
         Dim sgtype As Integer
-        Dim blineinto As Boolean
         Dim swskarc As SolidWorks.Interop.sldworks.SketchArc
-        Dim dimension As Object
 
-
-        swSelMgr = swModel.SelectionManager
 
         swModel.ClearSelection2(True)
 
@@ -881,8 +851,6 @@ Module Gear_Module
         If swsketch Is Nothing Then
             Return 3
         Else
-            arccnt = swsketch.GetArcCount
-
             sksegment1 = swsketch.GetSketchSegments
             sksegemntcnt = UBound(sksegment1)
 
@@ -903,7 +871,7 @@ Module Gear_Module
                     radius1 = swskarc.GetRadius * 1000
                     If Math.Abs(radius1 - r1) < Tol1 Then
 
-                        blineinto = skseg.Select(True)
+                        skseg.Select(True)
 
                         Exit For
                     End If
@@ -915,7 +883,7 @@ Module Gear_Module
         ' afterwards whatever its earlier state was.
         iswApp.SetUserPreferenceToggle(swUserPreferenceToggle_e.swInputDimValOnCreate, False)
 
-        dimension = swModel.AddDiameterDimension(dimx * Tol1, dimy * Tol1, 0)
+        swModel.AddDiameterDimension(dimx * Tol1, dimy * Tol1, 0)
 
         swModel.ClearSelection2(True)
 
@@ -931,16 +899,13 @@ Module Gear_Module
         Dim radius1 As Double
 
         Dim sksegment1 As Object
-        Dim arccnt, i, sksegemntcnt As Integer
+        Dim i, sksegemntcnt As Integer
         Dim swsketch As SolidWorks.Interop.sldworks.Sketch
-        Dim swSelMgr As SolidWorks.Interop.sldworks.SelectionMgr
 
         Dim skseg As SolidWorks.Interop.sldworks.SketchSegment
         Dim sgtype As Integer
         Dim blineinto As Boolean
         Dim swskarc As SolidWorks.Interop.sldworks.SketchArc
-
-        swSelMgr = swModel.SelectionManager
 
         swModel.ClearSelection2(True)
 
@@ -950,8 +915,6 @@ Module Gear_Module
             Setsg2 = 2
             Exit Function
         Else
-            arccnt = swsketch.GetArcCount
-
             sksegment1 = swsketch.GetSketchSegments
             sksegemntcnt = UBound(sksegment1)
 
@@ -978,7 +941,7 @@ Module Gear_Module
                     radius1 = swskarc.GetRadius * 1000
                     If Math.Abs(radius1 - r1) < Tol1 Then
 
-                        blineinto = skseg.Select(True)
+                        skseg.Select(True)
 
                         Exit For
                     End If
@@ -996,20 +959,14 @@ Module Gear_Module
 
     Function Setsg1(ByVal swModel As SolidWorks.Interop.sldworks.ModelDoc2, r1 As Double) As Integer
         Dim sksegment1 As Object
-        Dim arccnt, i, sksegemntcnt As Integer
+        Dim i, sksegemntcnt As Integer
         Dim swsketch As SolidWorks.Interop.sldworks.Sketch
-        Dim swSelMgr As SolidWorks.Interop.sldworks.SelectionMgr
 
         Dim skseg As SolidWorks.Interop.sldworks.SketchSegment
         Dim sgtype As Integer
-        Dim blineinto As Boolean
         Dim swskarc As SolidWorks.Interop.sldworks.SketchArc
 
-        Dim Arr1() As Double
-        Dim index1, index2 As Integer
         Dim radius1 As Double
-
-        swSelMgr = swModel.SelectionManager
 
         swModel.ClearSelection2(True)
 
@@ -1019,13 +976,8 @@ Module Gear_Module
             Setsg1 = 1
             Exit Function
         Else
-            arccnt = swsketch.GetArcCount
-
             sksegment1 = swsketch.GetSketchSegments
             sksegemntcnt = UBound(sksegment1)
-
-            index1 = 0
-            index2 = 0
 
             For i = 0 To sksegemntcnt
 
@@ -1035,20 +987,14 @@ Module Gear_Module
 
                 If sgtype = 1 Then
 
-                    ReDim Preserve Arr1(arccnt)
-                    arccnt = arccnt + 1
-
                     swskarc = skseg
                     radius1 = swskarc.GetRadius * 1000
-
-                    Arr1(arccnt - 1) = radius1
 
                     If Math.Abs(radius1 - r1) < Tol1 Then
                         ' Each matching arc is set to exactly r1, in metres, before it is
                         ' selected, so the coradial relation joins arcs of identical radius.
                         swskarc.SetRadius(r1 * Tol1)
-                        blineinto = skseg.Select(True)
-                        index1 = index1 + 1
+                        skseg.Select(True)
                     End If
 
                 End If
@@ -1071,12 +1017,11 @@ Module Gear_Module
     ''' </summary>
     Sub ExtrudeSketch(ByVal swModel As SolidWorks.Interop.sldworks.ModelDoc2, extrudeVal As Double)
         Dim swFeatMgr As SolidWorks.Interop.sldworks.FeatureManager
-        Dim swFeat As SolidWorks.Interop.sldworks.Feature
 
         swFeatMgr = swModel.FeatureManager
 
         If extrudeVal > 0 Then
-            swFeat = swFeatMgr.FeatureExtrusion2(True, _
+            swFeatMgr.FeatureExtrusion2(True, _
                                                  False, _
                                                  False, _
                                                  0, _
@@ -1093,7 +1038,7 @@ Module Gear_Module
                                                  False, False, False, True, True, True, 0, 0.0, False)
         Else
             extrudeVal = Math.Abs(extrudeVal)
-            swFeat = swFeatMgr.FeatureExtrusion2(True, _
+            swFeatMgr.FeatureExtrusion2(True, _
                                                  False, _
                                                  True, _
                                                  0, _
@@ -1122,9 +1067,6 @@ Module Gear_Module
         Dim RecCount As Integer
         Dim Entity As String
 
-        Dim SplPnt As Integer = 0
-        Dim BSP_n As Integer
-
         With sw1
             .TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited
             .Delimiters = New String() {","}
@@ -1133,7 +1075,6 @@ Module Gear_Module
 
             RecCount = -1
 
-            SplPnt = 0
             Erase FileArray
             Entity = ""
 
@@ -1151,12 +1092,7 @@ Module Gear_Module
                     Case "LINE"
                         rec = fields(0) + "," + fields(1) + "," + fields(2) + "," + fields(3) + "," + fields(4)
                     Case "BSPLINE"
-
                         rec = fields(0) + "," + fields(1)
-
-                        SplPnt = 0
-                        BSP_n = Val(fields(1))
-
                     Case Else
                         rec = fields(0) + "," + fields(1)
 
@@ -1486,13 +1422,7 @@ Module Gear_Module
                             ByVal swModel As SolidWorks.Interop.sldworks.ModelDoc2, _
                             ByVal StartPoint As Gear_Point3DClass) As Integer
 
-        Dim skptend() As Object
         Dim Retcode As Integer
-        Dim er As Integer
-
-        er = 0
-        skptend = Nothing
-
 
         '１行ずつ
         FormMe.Cursor = Cursors.WaitCursor
@@ -1515,7 +1445,6 @@ Module Gear_Module
                      ByVal Param As Gear_ParamClass, _
                      ByVal StartPoint As Gear_Point3DClass) As Integer
 
-        Dim swskpt, tmppoint As Object
         Dim arcstartp As Short
         Dim dxf() As Gear_GeoSetClass
         Dim EntityType, i, J, lop As Integer
@@ -1524,13 +1453,10 @@ Module Gear_Module
         Dim s0, s1 As Gear_Point3DClass
         Dim flag As Boolean
         Dim er As Integer
-        Dim pointIndex As Integer = -1
 
         Dim swsketch As SolidWorks.Interop.sldworks.Sketch
-        Dim swline As SolidWorks.Interop.sldworks.SketchLine
         Dim swskmanager As SolidWorks.Interop.sldworks.SketchManager
-        Dim sg1 As SolidWorks.Interop.sldworks.SketchSegment
-        Dim swsegmentarray() As SolidWorks.Interop.sldworks.SketchSegment = Nothing
+
 
         er = 0
 
@@ -1543,7 +1469,6 @@ Module Gear_Module
             ' segments.
             If swskmanager.ActiveSketch Is Nothing Then
                 swModel.InsertSketch2(True)
-                swsketch = swModel.GetActiveSketch()
             Else
                 flag = CheckSketch(swModel)
                 If Not flag Then
@@ -1580,18 +1505,9 @@ Module Gear_Module
                         s0.y = (sp.y + dxf(i).StartPoint.y) * Tol1
                         s1.x = (sp.x + dxf(i).EndPoint.x) * Tol1
                         s1.y = (sp.y + dxf(i).EndPoint.y) * Tol1
-                        tmppoint = swsketch.GetSketchPoints
-                        sg1 = swskmanager.CreateLine(s0.x, s0.y, 0, s1.x, s1.y, 0)
-                        pointIndex = pointIndex + 1
-                        ReDim Preserve swsegmentarray(pointIndex)
-                        swsegmentarray(pointIndex) = sg1
-
-                        swsketch = swModel.GetActiveSketch()
-                        swskpt = swsketch.GetSketchPoints
-                        swline = sg1
+                        swskmanager.CreateLine(s0.x, s0.y, 0, s1.x, s1.y, 0)
 
                     Case 2
-                        tmppoint = swsketch.GetSketchPoints
                         centerpoint.x = sp.x + dxf(i).CenterPoint.x
                         centerpoint.y = sp.y + dxf(i).CenterPoint.y
 
@@ -1605,19 +1521,11 @@ Module Gear_Module
                         ' rot=1.
                         arcstartp = 1
 
-                        sg1 = swskmanager.CreateArc(centerpoint.x * Tol1, centerpoint.y * Tol1, 0, s0.x * Tol1, s0.y * Tol1, 0, s1.x * Tol1, s1.y * Tol1, 0, arcstartp)
+                        swskmanager.CreateArc(centerpoint.x * Tol1, centerpoint.y * Tol1, 0, s0.x * Tol1, s0.y * Tol1, 0, s1.x * Tol1, s1.y * Tol1, 0, arcstartp)
                         ' 取得したスケッチにArc要素を追加
 
-                        pointIndex = pointIndex + 1
-                        ReDim Preserve swsegmentarray(pointIndex)
-                        swsegmentarray(pointIndex) = sg1
-
-                        swsketch = swModel.GetActiveSketch()
-
-                        swskpt = swsketch.GetSketchPoints
                     Case 3
 
-                        tmppoint = swsketch.GetSketchPoints
                         lop = dxf(i).n
                         ReDim Preserve pointarray(lop - 1)
                         For J = 0 To lop - 1
@@ -1626,19 +1534,7 @@ Module Gear_Module
 
                         Next
 
-                        sg1 = Make2DsketchSpline(pointarray, swModel, swskmanager, sp)
-
-                        pointIndex = pointIndex + 1
-                        ReDim Preserve swsegmentarray(pointIndex)
-                        swsegmentarray(pointIndex) = sg1
-
-                        swsketch = swModel.GetActiveSketch()
-                        swskpt = swsketch.GetSketchPoints
-
-                        s0.x = pointarray(0).x * Tol1
-                        s0.y = pointarray(0).y * Tol1
-                        s1.x = pointarray(UBound(pointarray)).x * Tol1
-                        s1.y = pointarray(UBound(pointarray)).y * Tol1
+                        Make2DsketchSpline(pointarray, swModel, swskmanager, sp)
                 End Select
             Next i
             swModel.SetAddToDB(False)
@@ -1652,8 +1548,9 @@ Module Gear_Module
                           ByVal r As Double, _
                           ByVal sp As Gear_Point3DClass) As Integer
         Dim startp1 As New Gear_Point3DClass
-        startp1.x = sp.x + 0
-        startp1.y = sp.y + 0
+        startp1.x = sp.x
+        startp1.y = sp.y
+
 
         Dim sg1 As SolidWorks.Interop.sldworks.SketchManager
         Dim sg As SolidWorks.Interop.sldworks.SketchSegment

@@ -302,14 +302,6 @@ Namespace SolidWorks.Interop.sldworks
             If Segments.Count = 0 Then Return Nothing
             Return Segments.Cast(Of Object).ToArray
         End Function
-
-        Public Function GetArcCount() As Integer
-            Return Segments.OfType(Of SketchArc).Count
-        End Function
-
-        Public Function GetSketchPoints() As Object
-            Return Segments.SelectMany(Function(s) s.Points).ToArray
-        End Function
     End Class
 
     ''' <summary>
