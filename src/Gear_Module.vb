@@ -111,14 +111,14 @@ Module Gear_Module
                     pointArray1, pointArray2, linearray1, linearray2, arcendpoint1, _
                     arcendpoint2, arcendpoint3, arcendpoint4)
 
-        ' All four writers are closed first so their buffered text is on disk before mergeFIle
+        ' All four writers are closed first so their buffered text is on disk before mergeFile
         ' reads the files back. TempFile holds them, and only this and the crossing path above
         ' close them.
         TempFile.swFile_SP.Close()
         TempFile.swFile_Line.Close()
         TempFile.swFile_ARC.Close()
         TempFile.swFile_Log.Close()
-        mergeFIle(TempFile)
+        mergeFile(TempFile)
         tmp1 = DrawMain(iSwApp, swModel, FormMe, Param, TempFile, startang_rad, startang_deg, endang_rad, endang_deg, pointArray1, pointArray2, linearray1, linearray2, arcendpoint1, arcendpoint2, arcendpoint3, arcendpoint4, SetRelationsFlag1, SetRelationsFlag2)
         ' Extruding consumes the sketch. Otherwise the sketch is reopened for editing. Neither
         ' happens when drawing returned a negative code, since then no gear was drawn.
@@ -562,7 +562,7 @@ Module Gear_Module
                  "," + (Param.df / 2).ToString + "," + startang_deg.ToString + _
                  "," + endang_deg.ToString()
 
-        ' Only the centre, radius and angles of ARC rows are used later, because SetElelement
+        ' Only the centre, radius and angles of ARC rows are used later, because SetElement
         ' rebuilds the ends from them. In calType 0 the ends therefore land at df/2 on the same
         ' rays as the root ends of the radial lines.
         TempFile.swFile_ARC.WriteLine(logstr)
@@ -735,7 +735,7 @@ Module Gear_Module
                       ByVal SetRelationsFlag2 As Integer) As Object
 
         Dim swFeature As SolidWorks.Interop.sldworks.Feature
-        Dim er, sg2id1, sg2id2, sg1id1, sg1id2 As Integer
+        Dim er, concentric_da, concentric_df, coradial_df, coradial_da As Integer
         Dim Ret(1) As Object
         Dim arrays() As Integer
         Dim gearcenterpoint As New Gear_Point3DClass
@@ -757,10 +757,10 @@ Module Gear_Module
             Exit Function
         End If
 
-        Dim swPartDoc As SolidWorks.Interop.sldworks.ModelDocExtension
-        swPartDoc = swModel.Extension
+        Dim swModelDocExt As SolidWorks.Interop.sldworks.ModelDocExtension
+        swModelDocExt = swModel.Extension
         'indexからsketchの名前を取得
-        swFeature = swPartDoc.GetLastFeatureAdded
+        swFeature = swModelDocExt.GetLastFeatureAdded
 
         swFeature.Select(False)
 
@@ -768,24 +768,24 @@ Module Gear_Module
         ' Concentric to the origin is applied first, then coradial among arcs of equal radius.
         ' Coradial shares centre and radius, so fixing one arc of each radius to the origin fixes
         ' all of them.
-        sg2id2 = Setsg2(swModel, Param.df * 0.5)
-        sg2id1 = Setsg2(swModel, Param.da * 0.5)
-        sg1id1 = Setsg1(swModel, Param.df * 0.5)
-        sg1id2 = Setsg1(swModel, Param.da * 0.5)
+        concentric_df = SetConcentric(swModel, Param.df * 0.5)
+        concentric_da = SetConcentric(swModel, Param.da * 0.5)
+        coradial_df = SetCoradial(swModel, Param.df * 0.5)
+        coradial_da = SetCoradial(swModel, Param.da * 0.5)
 
         ' The dimension positions are in millimetres and scaled to metres. With d=40 the pitch
         ' diameter text is placed at (-10, 0).
         If SetRelationsFlag1 = 1 Then
-            Setsg3(iswApp, swModel, Param.d * 0.5, Param.d * -0.25, 0)
-            Setsg3(iswApp, swModel, Param.df * 0.5, Param.df * 0.25, 0)
-            Setsg3(iswApp, swModel, Param.da * 0.5, Param.df * 0.25, Param.df * 0.25)
+            SetDiameterDimension(iswApp, swModel, Param.d * 0.5, Param.d * -0.25, 0)
+            SetDiameterDimension(iswApp, swModel, Param.df * 0.5, Param.df * 0.25, 0)
+            SetDiameterDimension(iswApp, swModel, Param.da * 0.5, Param.df * 0.25, Param.df * 0.25)
         End If
         '
         If SetRelationsFlag2 = 1 Then
-            Setsg4(swModel)
+            SetFixed(swModel)
         End If
         '
-        arrays = {sg2id2, sg2id1, sg1id1, sg1id2}
+        arrays = {concentric_df, concentric_da, coradial_df, coradial_da}
         Ret(0) = er
         Ret(1) = arrays
         DrawMain = Ret
@@ -795,9 +795,9 @@ Module Gear_Module
     ''' <summary>
     ''' Fixes every segment of the active sketch. Returns 4 when no sketch is active, otherwise 0.
     ''' </summary>
-    Function Setsg4(ByVal swModel As SolidWorks.Interop.sldworks.ModelDoc2) As Integer
+    Function SetFixed(ByVal swModel As SolidWorks.Interop.sldworks.ModelDoc2) As Integer
         Dim sksegment1 As Object
-        Dim i, sksegemntcnt As Integer
+        Dim i, sksegmentcnt As Integer
         Dim swsketch As SolidWorks.Interop.sldworks.Sketch
         Dim skseg As SolidWorks.Interop.sldworks.SketchSegment
 
@@ -806,15 +806,15 @@ Module Gear_Module
         swsketch = swModel.GetActiveSketch
 
         If swsketch Is Nothing Then
-            Setsg4 = 4
+            SetFixed = 4
             Exit Function
         Else
             sksegment1 = swsketch.GetSketchSegments
-            sksegemntcnt = UBound(sksegment1)
+            sksegmentcnt = UBound(sksegment1)
 
             swModel.ClearSelection2(True)
 
-            For i = 0 To sksegemntcnt
+            For i = 0 To sksegmentcnt
 
                 skseg = sksegment1(i)
 
@@ -824,19 +824,19 @@ Module Gear_Module
             swModel.SketchAddConstraints("sgFIXED")
         End If
 
-        Setsg4 = 0
+        SetFixed = 0
     End Function
 
     '/// 寸法を拘束する
     '
 
-    Function Setsg3(iswApp As SldWorks, ByVal swModel As SolidWorks.Interop.sldworks.ModelDoc2, r1 As Double, dimx As Double, dimy As Double) As Integer
+    Function SetDiameterDimension(iswApp As SldWorks, ByVal swModel As SolidWorks.Interop.sldworks.ModelDoc2, r1 As Double, dimx As Double, dimy As Double) As Integer
         '
 
         Dim radius1 As Double
 
         Dim sksegment1 As Object
-        Dim i, sksegemntcnt As Integer
+        Dim i, sksegmentcnt As Integer
         Dim swsketch As SolidWorks.Interop.sldworks.Sketch
 
         Dim skseg As SolidWorks.Interop.sldworks.SketchSegment
@@ -852,11 +852,11 @@ Module Gear_Module
             Return 3
         Else
             sksegment1 = swsketch.GetSketchSegments
-            sksegemntcnt = UBound(sksegment1)
+            sksegmentcnt = UBound(sksegment1)
 
             swModel.ClearSelection2(True)
 
-            For i = 0 To sksegemntcnt
+            For i = 0 To sksegmentcnt
 
                 skseg = sksegment1(i)
 
@@ -895,11 +895,11 @@ Module Gear_Module
     '/// 円外径を拘束する
     '
 
-    Function Setsg2(ByVal swModel As SolidWorks.Interop.sldworks.ModelDoc2, r1 As Double) As Integer
+    Function SetConcentric(ByVal swModel As SolidWorks.Interop.sldworks.ModelDoc2, r1 As Double) As Integer
         Dim radius1 As Double
 
         Dim sksegment1 As Object
-        Dim i, sksegemntcnt As Integer
+        Dim i, sksegmentcnt As Integer
         Dim swsketch As SolidWorks.Interop.sldworks.Sketch
 
         Dim skseg As SolidWorks.Interop.sldworks.SketchSegment
@@ -912,11 +912,11 @@ Module Gear_Module
         swsketch = swModel.GetActiveSketch
 
         If swsketch Is Nothing Then
-            Setsg2 = 2
+            SetConcentric = 2
             Exit Function
         Else
             sksegment1 = swsketch.GetSketchSegments
-            sksegemntcnt = UBound(sksegment1)
+            sksegmentcnt = UBound(sksegment1)
 
             swModel.ClearSelection2(True)
 
@@ -928,7 +928,7 @@ Module Gear_Module
                 blineinto = swModel.Extension.SelectByID2("Point1@Origin", "EXTSKETCHPOINT", 0, 0, 0, True, 0, Nothing, 0)
             End If
 
-            For i = 0 To sksegemntcnt
+            For i = 0 To sksegmentcnt
 
                 skseg = sksegment1(i)
 
@@ -951,15 +951,15 @@ Module Gear_Module
             swModel.SketchAddConstraints("sgCONCENTRIC")
         End If
 
-        Setsg2 = 0
+        SetConcentric = 0
     End Function
 
     '/// 円外径を拘束する
     '
 
-    Function Setsg1(ByVal swModel As SolidWorks.Interop.sldworks.ModelDoc2, r1 As Double) As Integer
+    Function SetCoradial(ByVal swModel As SolidWorks.Interop.sldworks.ModelDoc2, r1 As Double) As Integer
         Dim sksegment1 As Object
-        Dim i, sksegemntcnt As Integer
+        Dim i, sksegmentcnt As Integer
         Dim swsketch As SolidWorks.Interop.sldworks.Sketch
 
         Dim skseg As SolidWorks.Interop.sldworks.SketchSegment
@@ -973,13 +973,13 @@ Module Gear_Module
         swsketch = swModel.GetActiveSketch
 
         If swsketch Is Nothing Then
-            Setsg1 = 1
+            SetCoradial = 1
             Exit Function
         Else
             sksegment1 = swsketch.GetSketchSegments
-            sksegemntcnt = UBound(sksegment1)
+            sksegmentcnt = UBound(sksegment1)
 
-            For i = 0 To sksegemntcnt
+            For i = 0 To sksegmentcnt
 
                 skseg = sksegment1(i)
 
@@ -1006,7 +1006,7 @@ Module Gear_Module
 
         End If
 
-        Setsg1 = 0
+        SetCoradial = 0
         '
     End Function
 
@@ -1084,7 +1084,7 @@ Module Gear_Module
                 rec = ""
                 Entity = fields(0)
 
-                ' Each record is rebuilt with only the fields SetElelement reads. A BSPLINE header
+                ' Each record is rebuilt with only the fields SetElement reads. A BSPLINE header
                 ' is followed by its count of two-field point rows.
                 Select Case Entity
                     Case "ARC"
@@ -1371,7 +1371,7 @@ Module Gear_Module
     ''' exist, the merged file stays empty. An empty LINE file is skipped, but an empty ARC file
     ''' ends the merge after one blank line, before SP is read.
     ''' </summary>
-    Sub mergeFIle(ByVal TempFile As Gear_TempFileClass)
+    Sub mergeFile(ByVal TempFile As Gear_TempFileClass)
         Dim sr_index As Integer = 0
         Dim logstr As String
         Dim sr As StreamReader
@@ -1461,7 +1461,7 @@ Module Gear_Module
         er = 0
 
         If LineArray IsNot Nothing Then
-            dxf = SetElelement(LineArray, RoundInt)
+            dxf = SetElement(LineArray, RoundInt)
             '
             swskmanager = swModel.SketchManager
             ' With no open sketch a new one is inserted. If there is still no active sketch, the
@@ -1482,9 +1482,9 @@ Module Gear_Module
             ' loop.
             swModel.SetAddToDB(True)
 
-            ' The pitch circle goes in first as construction geometry. Setsg3 later finds it by
-            ' radius d/2. Its radius differs from da/2 by m and from df/2 by 1.25m, so the radius
-            ' matches in Setsg1 and Setsg2 never pick it for any module above Tol1.
+            ' The pitch circle goes in first as construction geometry. SetDiameterDimension later
+            ' finds it by radius d/2. Its radius differs from da/2 by m and from df/2 by 1.25m, so the
+            ' radius matches in SetCoradial and SetConcentric never pick it for any module above Tol1.
             DrawPitchCir(swModel, Param.d, StartPoint)
 
             For i = 0 To UBound(dxf)
@@ -1579,7 +1579,7 @@ Module Gear_Module
         End Try
     End Function
 
-    Function SetElelement(ByVal LineArray() As String, ByVal Roundint As Integer) As Gear_GeoSetClass()
+    Function SetElement(ByVal LineArray() As String, ByVal Roundint As Integer) As Gear_GeoSetClass()
 
         Dim arrangearry(5) As Double
         Dim radius As Double
@@ -1663,7 +1663,7 @@ Module Gear_Module
             End Select
         Next j
 
-        SetElelement = pointArray
+        SetElement = pointArray
 
     End Function
 
