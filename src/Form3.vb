@@ -113,7 +113,7 @@ Public Class Form3
 
         'モデルパラメータ計算
         Dim z As Integer = Val(TextBox_z.Text)               '歯数
-        Dim d As Double = Val(TextBox_pitch.Text)               '基準直径 (ピッチ円直径)
+        Dim d As Double               '基準直径 (ピッチ円直径)
         '基礎円径計算
         d = z * m   '基準直径 (ピッチ円直径)
         ' With m = 1, z = 20 and a = 20 deg, d = 20 and db = 20 * cos(20 deg), about 18.79.
@@ -184,7 +184,7 @@ Public Class Form3
 
         'モデルパラメータ計算
         Dim z As Integer = Val(TextBox_z.Text)               '歯数
-        Dim d As Double = Val(TextBox_pitch.Text)               '基準直径 (ピッチ円直径)
+        Dim d As Double               '基準直径 (ピッチ円直径)
         '基礎円径計算
         d = z * m   '基準直径 (ピッチ円直径)
         Dim db As Double = d * Math.Cos(deg2rad(a))
@@ -206,7 +206,7 @@ Public Class Form3
 
         'モデルパラメータ計算
         Dim z As Integer = Val(TextBox_z.Text)               '歯数
-        Dim d As Double = Val(TextBox_pitch.Text)               '基準直径 (ピッチ円直径)
+        Dim d As Double               '基準直径 (ピッチ円直径)
         '基礎円径計算
         d = z * m   '基準直径 (ピッチ円直径)
         Dim db As Double = d * Math.Cos(deg2rad(a))

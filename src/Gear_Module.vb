@@ -160,7 +160,7 @@ Module Gear_Module
         Dim pitchang_rad As Double
         Dim pitchang_deg As Double
         Dim pitch_r As Double
-        Dim er As Integer
+        Dim calType As Integer
         Dim LogFilePath As String
         Dim nowDateTime As DateTime
         Dim DateTimeStr As String
@@ -254,12 +254,12 @@ Module Gear_Module
         ' when df >= db: the profile starts on the root circle and no lines are drawn. With a =
         ' 20° the switch comes at z >= 42, since z - 2.5 >= z·cos a needs z >= 41.45.
         If df < db Then
-            er = 0
+            calType = 0
         Else
-            er = 1
+            calType = 1
         End If
 
-        If er = 0 Then
+        If calType = 0 Then
             dr0 = (da - db) / 2
             ' pitch_r splits the radial span into lop-1 steps, so lop points cover both ends. In
             ' the example above, dr0 ≈ 3.206 and lop=10 give pitch_r ≈ 0.356.
@@ -360,7 +360,7 @@ Module Gear_Module
         Param.sang_rad = sang_rad
         Param.sang_deg = sang_deg
         Param.lop = lop
-        Param.calType = er
+        Param.calType = calType
         Param.RoundInt = RoundInt
 
         TempFile.swFile_SP = swFile_SP
@@ -1552,10 +1552,10 @@ Module Gear_Module
         startp1.y = sp.y
 
 
-        Dim sg1 As SolidWorks.Interop.sldworks.SketchManager
+        Dim swskmanager As SolidWorks.Interop.sldworks.SketchManager
         Dim sg As SolidWorks.Interop.sldworks.SketchSegment
-        sg1 = swModel.SketchManager
-        sg = sg1.CreateCircle(startp1.x * Tol1, startp1.y * Tol1, 0, (r * 0.5) * Tol1, 0, 0)
+        swskmanager = swModel.SketchManager
+        sg = swskmanager.CreateCircle(startp1.x * Tol1, startp1.y * Tol1, 0, (r * 0.5) * Tol1, 0, 0)
         ' With no active sketch nothing is drawn; DrawGeo's check then returns -1.
         If sg IsNot Nothing Then sg.ConstructionGeometry = True
         Return 0
@@ -1589,7 +1589,7 @@ Module Gear_Module
         Dim pointArray() As Gear_GeoSetClass = Nothing
         Dim s0, s1 As New Gear_Point3DClass
         Dim j As Integer
-        Dim pos32 As String
+        Dim rec As String
         Dim lop As Integer
         Dim tmpplarray(), tmpparray() As Double
         Dim startangle As Double
@@ -1599,8 +1599,8 @@ Module Gear_Module
         Dim px, py As Double
 
         For j = 0 To UBound(LineArray)
-            pos32 = LineArray(j)
-            words = Split(pos32, ",")
+            rec = LineArray(j)
+            words = Split(rec, ",")
             pl = words(0)
             Select Case pl
                 Case "LINE"
@@ -1649,8 +1649,8 @@ Module Gear_Module
                     ' rows after each BSPLINE header.
                     For splpnt = 0 To lop - 1
                         j = j + 1
-                        pos32 = LineArray(j)
-                        words = Split(pos32, ",")
+                        rec = LineArray(j)
+                        words = Split(rec, ",")
 
                         tmpplarray(splpnt) = Val(Trim(words(0)))
                         tmpparray(splpnt) = Val(Trim(words(1)))
