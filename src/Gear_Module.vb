@@ -1457,7 +1457,6 @@ Module Gear_Module
         Dim swsketch As SolidWorks.Interop.sldworks.Sketch
         Dim swskmanager As SolidWorks.Interop.sldworks.SketchManager
 
-
         er = 0
 
         If LineArray IsNot Nothing Then
@@ -1550,7 +1549,6 @@ Module Gear_Module
         Dim startp1 As New Gear_Point3DClass
         startp1.x = sp.x
         startp1.y = sp.y
-
 
         Dim swskmanager As SolidWorks.Interop.sldworks.SketchManager
         Dim sg As SolidWorks.Interop.sldworks.SketchSegment
